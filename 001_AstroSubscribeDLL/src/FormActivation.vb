@@ -259,9 +259,9 @@ Public Class FormActivation
             End If
 
             Using ping As New Ping()
-                ' Google's public DNS address is pinged with a 2000 ms timeout. Any exception
-                ' counts as no connection.
-                Dim reply = ping.Send("8.8.8.8", 2000)
+                ' The host named by ASTRO_PING_HOST (8.8.8.8 when unset) is pinged with a 2000 ms
+                ' timeout. Any exception counts as no connection.
+                Dim reply = ping.Send(If(Environment.GetEnvironmentVariable("ASTRO_PING_HOST"), "8.8.8.8"), 2000)
                 Return (reply.Status = IPStatus.Success)
             End Using
         Catch ex As Exception
