@@ -647,7 +647,7 @@ Public Class AstroMonth
         'where PI = 0.75 (as use sign => 12 hr * 18/24 = 0.75). In other words, if LST is 18:00,
         'it's three-quarters through January 1. With this formula, it will work for any LST.
         ' 2) Compute the corresponding Julian Date for that “local-noon‐UTC” moment
-        Dim jd As Double = julian(chart_day, chart_mon, chart_year) + diffhr / 24.0
+        Dim jd As Double = julian(chart_day, chart_mon, chart_year) - 0.5 + diffhr / 24.0
 
         ' 3) Get the Amanta & Purnimanta names from MonthCalProvider
         '    (which internally creates a sunLon provider and a moonLon provider, and does
@@ -679,7 +679,7 @@ Public Class AstroMonth
         'where PI = 0.75 (as use sign => 12 hr * 18/24 = 0.75). In other words, if LST is 18:00,
         'it's three-quarters through January 1. With this formula, it will work for any LST.
         ' 2) Compute the corresponding Julian Date for that “local-noon‐UTC” moment
-        Dim jd As Double = julian(chart_day, chart_mon, chart_year) + diffhr / 24.0
+        Dim jd As Double = julian(chart_day, chart_mon, chart_year) - 0.5 + diffhr / 24.0
 
         ' 3) Return both Amanta & Purnimanta names from MonthCalProvider
         '    (which internally creates a sunLon provider and a moonLon provider, and does
@@ -700,7 +700,7 @@ Public Class AstroMonth
 
         ' --- Same as before to get “jd = UTC Julian Date” ---
         Dim diffhr = lst - tz
-        Dim jd As Double = julian(chart_day, chart_mon, chart_year) + diffhr / 24.0
+        Dim jd As Double = julian(chart_day, chart_mon, chart_year) - 0.5 + diffhr / 24.0
 
         ' --- Build fresh sun/moon providers ---
         Dim sunLon = CreateSunLonProvider(tz, lon, lat)

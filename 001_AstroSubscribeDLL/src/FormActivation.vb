@@ -110,8 +110,12 @@ Public Class FormActivation
 
     Private Sub formactivation_load(sender As Object, e As EventArgs) Handles MyBase.Load
     End Sub
+    Private exiting As Boolean
     Private Sub formactivation_closing(sender As Object, e As EventArgs) Handles MyBase.Closing
-        ' Closing this dialog ends the whole application, not just the form.
+        ' Closing this dialog ends the whole application, not just the form. Application.Exit
+        ' closes this form again, and Mono's Exit does not stop that loop, so it runs once.
+        If exiting Then Return
+        exiting = True
         Application.Exit()
     End Sub
 
