@@ -38,16 +38,26 @@ Public Class AstroCalTests
         ' The true node stood near 123.95 at J2000.0, the mean node at 125.04.
         Assert.InRange(CDbl(trueNode.planetvalue(8)), 123.85, 124.05)
         Assert.Equal(CDbl(trueNode.planetvalue(8)) + 180, CDbl(trueNode.planetvalue(9)), 6)
+        ' 03:00 in zone +5.5 on 2 January is 21:30 UT on 1 January: the node is that of the UT date.
+        Dim local = Western(True), utc = Western(True)
+        local.planetcal(2, 1, 2000, 3.0, 5.5, 77.2, 28.6)
+        utc.planetcal(1, 1, 2000, 21.5, 0, 77.2, 28.6)
+        Assert.Equal(CDbl(utc.planetvalue(8)), CDbl(local.planetvalue(8)), 6)
 
         ' Lahiri was 23 deg 51' (23.857) at 2000.0: the Vedic Sun is the tropical one less that.
         Dim vedic As New astrocal(astrocal.TypeOfMethod.vedic, astrocal.TypeOfAyan.Lahiri, astrocal.TypeofChart.birth, False)
         vedic.planetcal(1, 1, 2000, 12.0, 0, 0, 51.48)
         Assert.InRange(280.38 - CDbl(vedic.planetvalue(1)), 23.8, 23.92)
-        For Each ayan In {astrocal.TypeOfAyan.Kpold, astrocal.TypeOfAyan.KpNew, astrocal.TypeOfAyan.Raman}
+        For Each ayan In {astrocal.TypeOfAyan.Kpold, astrocal.TypeOfAyan.KpNew, astrocal.TypeOfAyan.Raman, astrocal.TypeOfAyan.kpstline}
             Dim kp As New astrocal(astrocal.TypeOfMethod.Kp, ayan, astrocal.TypeofChart.birth, False)
             kp.planetcal(1, 1, 2000, 12.0, 0, 0, 51.48)
             Near(280.38 - kp.ayanamsha(ayan, 1.0, 2000.0), CDbl(kp.planetvalue(1)))
         Next
+        ' kpstline takes the chart's own date, not the one an earlier housecal left behind.
+        Dim stale As New astrocal(astrocal.TypeOfMethod.Kp, astrocal.TypeOfAyan.kpstline, astrocal.TypeofChart.birth, False)
+        stale.housecal(1, 1, 1950, 12.0, 0, 0, 51.48)
+        stale.planetcal(1, 1, 2000, 12.0, 0, 0, 51.48)
+        Near(280.38 - stale.ayanamsha(astrocal.TypeOfAyan.kpstline, 1.0, 2000.0), CDbl(stale.planetvalue(1)))
     End Sub
 
     <Fact>

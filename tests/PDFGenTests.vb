@@ -21,6 +21,7 @@ Public Class PDFGenTests
 
     Public Sub Dispose() Implements IDisposable.Dispose
         Console.SetOut(New StreamWriter(Console.OpenStandardOutput()) With {.AutoFlush = True})
+        Environment.ExitCode = 0
         For Each pdf In NewPdfs("*")
             File.Delete(pdf)
         Next
@@ -99,6 +100,7 @@ Public Class PDFGenTests
     Public Sub TooFewArgumentsPrintTheUsage()
         PDFGen.Module1.Main({"OnePageReport"})
         Assert.Contains("Error: Invalid arguments. Expected: ReportType FilePath", output.ToString())
+        Assert.Equal(1, Environment.ExitCode)
     End Sub
 
     <Fact>
@@ -116,6 +118,8 @@ Public Class PDFGenTests
         WriteInput(0)
         PDFGen.Module1.Main({"OnePageReport", input})
         Assert.Contains("Call1pageReport", output.ToString())
+        Assert.Contains(New IndexOutOfRangeException().Message, output.ToString())
+        Assert.Equal(1, Environment.ExitCode)
         Assert.Empty(NewPdfs("*"))
         Assert.False(File.Exists(input))
     End Sub

@@ -512,8 +512,8 @@ Public Class astrocal
         'from trueRahu replaces the one set by moon.
         ''
         If mynodetype = True Then   'Calculate node plus ketu
-            ' trueRahu reads m_GMT, so it relies on the Calc call above. Its tropical result is
-            ' reduced by the Lahiri ayanamsa.
+            ' trueRahu reads m_b6 and m_GMT, so it relies on the Calc call above. Its tropical
+            ' result is reduced by the Lahiri ayanamsa.
             plntlongitude(8) = moddeg(trueRahu(m_day, m_mon, m_year) - ayanamsha(TypeOfAyan.Lahiri, m_b6))
             plntlongitude(9) = moddeg(plntlongitude(8) + 180)
         End If
@@ -524,7 +524,7 @@ Public Class astrocal
         plntlongitude(22) = plntlongitude(9)
         'A planet is retrograde when its longitude decreases, allowing for a crossing through zero.
         For i = 3 To 12
-            If plntlongitude(i) > plntlongitude(i + 13) Then
+            If plntlongitude(i) > plntlongitude(i + 13) And plntlongitude(i) - plntlongitude(i + 13) < 359 Then
                 m_planret(i) = True
             ElseIf (plntlongitude(i) < plntlongitude(i + 13) And Math.Abs(plntlongitude(i) - plntlongitude(i + 13))) > 359 Then
                 m_planret(i) = True
@@ -557,8 +557,9 @@ Public Class astrocal
                     plntlongitude(i) = moddeg(plntlongitude(i) + ayanamsha(TypeOfAyan.Lahiri, m_b6) - ayanamsha(TypeOfAyan.KpNew, m_b6))
                 Next
             Case TypeOfAyan.kpstline
+                ' m_ayan is the kpstline value for the chart's own GMT date, set by the Calc call.
                 For i = 1 To 12
-                    plntlongitude(i) = moddeg(plntlongitude(i) + ayanamsha(TypeOfAyan.Lahiri, m_b6) - ayanamsha(TypeOfAyan.kpstline, m_b6))
+                    plntlongitude(i) = moddeg(plntlongitude(i) + ayanamsha(TypeOfAyan.Lahiri, m_b6) - m_ayan)
                 Next
         End Select
     End Sub
@@ -662,7 +663,8 @@ Public Class astrocal
         End If
         Dim n As Integer = DayOfTheYear(day, mon, year)
         Dim t As Double = lon / 15
-        Dim Tro As Double = n + (6 - t) / 24
+        ' The sun's position is taken at about 18:00 local time, the approximate time of setting.
+        Dim Tro As Double = n + (18 - t) / 24
         Dim M As Double = (0.9856 * Tro - 3.289)
 
         Dim Lrolo As Double = M + (1.916 * Math.Sin(M * pi / 180) + 0.02 * Math.Sin(2 * M * pi / 180)) + 282.634
@@ -1222,7 +1224,9 @@ Public Class astrocal
     Private Function trueRahu(ByVal m_day As Integer, ByVal m_mon As Integer, ByVal m_year As Long) As Double
         Dim rahu As Double, b As Double, d As Double, e As Double, f As Double, g As Double, h As Double, i As Double, j As Double
         ' 2451545 is the julian date of noon 1 Jan 2000. 36525 is number of days in a julian century
-        m_julian = julian(m_day, m_mon, m_year)
+        ' The day number of the GMT date, taken back from m_b6 of the last Calc run: the local date
+        ' passed in is a day off whenever the time zone moves GMT past midnight.
+        m_julian = m_b6 * 36525 + 2415020 - m_GMT / 24 + 0.5
         Const m_julian2000 As Single = 2451545
         Const m_julianCentury As Single = 36525
         ' b is in Julian centuries from J2000 and is zero at 1 January 2000, 12:00 GMT. It uses

@@ -20,6 +20,7 @@ Public Module Module1
             ' Expects the report type, then the file path. The path may span several arguments.
             If args.Length < 2 Then
                 Console.WriteLine("Error: Invalid arguments. Expected: ReportType FilePath")
+                Environment.ExitCode = 1
                 ' Keeps the window open so the message stays visible before exit.
                 Console.ReadLine()
                 Return
@@ -60,8 +61,11 @@ Public Module Module1
                 callMuhurtham(ejsonContent)
             End If
         Catch ex As Exception
-            ' Only the stack trace is shown. ReadLine keeps the console open so it can be read.
+            ' The message, then the stack trace, and a failing exit code for the caller. ReadLine
+            ' keeps the console open so it can be read.
+            Console.WriteLine(ex.Message)
             Console.Write(ex.StackTrace.ToString)
+            Environment.ExitCode = 1
             Console.ReadLine()
         Finally
             ' Runs after success, failure or an unknown type, so the input file never outlives the
