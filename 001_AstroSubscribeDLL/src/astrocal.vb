@@ -514,7 +514,7 @@ Public Class astrocal
         If mynodetype = True Then   'Calculate node plus ketu
             ' trueRahu reads m_b6 and m_GMT, so it relies on the Calc call above. Its tropical
             ' result is reduced by the Lahiri ayanamsa.
-            plntlongitude(8) = moddeg(trueRahu(m_day, m_mon, m_year) - ayanamsha(TypeOfAyan.Lahiri, m_b6))
+            plntlongitude(8) = moddeg(trueRahu() - ayanamsha(TypeOfAyan.Lahiri, m_b6))
             plntlongitude(9) = moddeg(plntlongitude(8) + 180)
         End If
         'Sun, moon and nodes get the same later values, so they are never retrograde.
@@ -1221,11 +1221,11 @@ Public Class astrocal
         plntlongitude(22) = pv
     End Sub
 
-    Private Function trueRahu(ByVal m_day As Integer, ByVal m_mon As Integer, ByVal m_year As Long) As Double
+    Private Function trueRahu() As Double
         Dim rahu As Double, b As Double, d As Double, e As Double, f As Double, g As Double, h As Double, i As Double, j As Double
         ' 2451545 is the julian date of noon 1 Jan 2000. 36525 is number of days in a julian century
-        ' The day number of the GMT date, taken back from m_b6 of the last Calc run: the local date
-        ' passed in is a day off whenever the time zone moves GMT past midnight.
+        ' The day number of the GMT date (not the local one), taken back from m_b6 of the last Calc
+        ' run.
         m_julian = m_b6 * 36525 + 2415020 - m_GMT / 24 + 0.5
         Const m_julian2000 As Single = 2451545
         Const m_julianCentury As Single = 36525
