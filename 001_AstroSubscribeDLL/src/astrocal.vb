@@ -626,31 +626,31 @@ Public Class astrocal
         End If
         Dim n As Integer = DayOfTheYear(day, mon, year)
         Dim t As Double = lon / 15
-        Dim Tro As Double = n + (6 - t) / 24
-        Dim M As Double = (0.9856 * Tro - 3.289)
-        Dim Lrolo As Double = M + (1.916 * Math.Sin(M * pi / 180) + 0.02 * Math.Sin(2 * M * pi / 180)) + 282.634
-        Lrolo = moddeg(Lrolo)
-        Dim RArro As Double = Math.Atan(0.91764 * Math.Tan(Lrolo * pi / 180)) * (180 / pi)
-        RArro = moddeg(RArro)
-        Dim Lquad As Double = Int(Lrolo / 90) * 90
-        Dim RAquad As Double = Int(RArro / 90) * 90
+        Dim approxTime As Double = n + (6 - t) / 24
+        Dim M As Double = (0.9856 * approxTime - 3.289)
+        Dim sunLong As Double = M + (1.916 * Math.Sin(M * pi / 180) + 0.02 * Math.Sin(2 * M * pi / 180)) + 282.634
+        sunLong = moddeg(sunLong)
+        Dim RA As Double = Math.Atan(0.91764 * Math.Tan(sunLong * pi / 180)) * (180 / pi)
+        RA = moddeg(RA)
+        Dim Lquad As Double = Int(sunLong / 90) * 90
+        Dim RAquad As Double = Int(RA / 90) * 90
         ' Atan loses the quadrant. Adding the difference between the 90-degree quadrants of the
         ' longitude and the right ascension puts both in the same quadrant before conversion to
         ' hours.
-        RArro = RArro + (Lquad - RAquad)
-        RArro = RArro / 15
-        Dim jsdjul As Double = 0.39782 * Math.Sin(Lrolo * pi / 180)
-        Dim whiin As Double = Math.Cos(Math.Asin(jsdjul))
+        RA = RA + (Lquad - RAquad)
+        RA = RA / 15
+        Dim sinDec As Double = 0.39782 * Math.Sin(sunLong * pi / 180)
+        Dim cosDec As Double = Math.Cos(Math.Asin(sinDec))
         ' 90.833 degrees is the zenith used for sunrise and sunset, about 50 arcminutes below the
         ' geometric horizon. A value outside [-1, 1] means the sun stays up or down all day.
-        Dim zerohour As Double = (Math.Cos(90.833 * pi / 180) - (jsdjul * Math.Sin(lat * pi / 180))) / (whiin * Math.Cos(lat * pi / 180))
-        If zerohour < -1 Or zerohour > 1 Then
+        Dim cosH As Double = (Math.Cos(90.833 * pi / 180) - (sinDec * Math.Sin(lat * pi / 180))) / (cosDec * Math.Cos(lat * pi / 180))
+        If cosH < -1 Or cosH > 1 Then
             Throw New InvalidOperationException($"Sun never rises/sets at {lat}° on {day}/{mon}/{year}")
         End If
         ' Rising uses 360 minus the hour angle; FindSunSetTime uses the hour angle itself.
-        Dim secho As Double = ((360 - (Math.Acos(zerohour) * 180 / pi)) / 15) + RArro - (0.06571 * Tro) - 6.622 - t
+        Dim ut As Double = ((360 - (Math.Acos(cosH) * 180 / pi)) / 15) + RA - (0.06571 * approxTime) - 6.622 - t
         ' The result is wrapped once into [0, 24).
-        SunriseTime = secho + tz
+        SunriseTime = ut + tz
         If SunriseTime < 0 Then SunriseTime += 24
         If SunriseTime >= 24 Then
             SunriseTime -= 24
@@ -664,27 +664,27 @@ Public Class astrocal
         Dim n As Integer = DayOfTheYear(day, mon, year)
         Dim t As Double = lon / 15
         ' The sun's position is taken at about 18:00 local time, the approximate time of setting.
-        Dim Tro As Double = n + (18 - t) / 24
-        Dim M As Double = (0.9856 * Tro - 3.289)
+        Dim approxTime As Double = n + (18 - t) / 24
+        Dim M As Double = (0.9856 * approxTime - 3.289)
 
-        Dim Lrolo As Double = M + (1.916 * Math.Sin(M * pi / 180) + 0.02 * Math.Sin(2 * M * pi / 180)) + 282.634
-        Lrolo = moddeg(Lrolo)
-        Dim RArro As Double = Math.Atan(0.91764 * Math.Tan(Lrolo * pi / 180)) * (180 / pi)
-        RArro = moddeg(RArro)
-        Dim Lquad As Double = Int(Lrolo / 90) * 90
-        Dim RAquad As Double = Int(RArro / 90) * 90
-        RArro = RArro + (Lquad - RAquad)
-        RArro = RArro / 15
-        Dim jsdjul As Double = 0.39782 * Math.Sin(Lrolo * pi / 180)
-        Dim whiin As Double = Math.Cos(Math.Asin(jsdjul))
-        Dim zerohour As Double = (Math.Cos(90.833 * pi / 180) - (jsdjul * Math.Sin(lat * pi / 180))) / (whiin * Math.Cos(lat * pi / 180))
-        'Calculation only valid if zerohour lies in [-1, 1].
-        If zerohour < -1 Or zerohour > 1 Then
+        Dim sunLong As Double = M + (1.916 * Math.Sin(M * pi / 180) + 0.02 * Math.Sin(2 * M * pi / 180)) + 282.634
+        sunLong = moddeg(sunLong)
+        Dim RA As Double = Math.Atan(0.91764 * Math.Tan(sunLong * pi / 180)) * (180 / pi)
+        RA = moddeg(RA)
+        Dim Lquad As Double = Int(sunLong / 90) * 90
+        Dim RAquad As Double = Int(RA / 90) * 90
+        RA = RA + (Lquad - RAquad)
+        RA = RA / 15
+        Dim sinDec As Double = 0.39782 * Math.Sin(sunLong * pi / 180)
+        Dim cosDec As Double = Math.Cos(Math.Asin(sinDec))
+        Dim cosH As Double = (Math.Cos(90.833 * pi / 180) - (sinDec * Math.Sin(lat * pi / 180))) / (cosDec * Math.Cos(lat * pi / 180))
+        'Calculation only valid if cosH lies in [-1, 1].
+        If cosH < -1 Or cosH > 1 Then
             Throw New InvalidOperationException($"Sun never rises/sets at {lat}° on {day}/{mon}/{year}")
         End If
         ' Setting uses the hour angle directly, unlike the 360 - H in FindSunRiseTime.
-        Dim secho As Double = (Math.Acos(zerohour) * (180 / pi) / 15) + RArro - (0.06571 * Tro) - 6.622 - t
-        SunsetTime = secho + tz
+        Dim ut As Double = (Math.Acos(cosH) * (180 / pi) / 15) + RA - (0.06571 * approxTime) - 6.622 - t
+        SunsetTime = ut + tz
         If SunsetTime < 0 Then SunsetTime += 24
         If SunsetTime >= 24 Then
             SunsetTime -= 24
@@ -785,40 +785,40 @@ Public Class astrocal
         End If
 
         ' 1.  Convert ascendant to radians.
-        Dim rad_num_x As Double = fnrad(num_Sayan_lagna)
+        Dim rad_num_asc As Double = fnrad(num_Sayan_lagna)
 
         ' 2.  Convert obliquity to radians
         Dim rad_num_obliquity As Double = fnrad(23.44)
 
         ' 3.  Precompute trig values:
-        Dim rad_costheta As Double = Math.Cos(rad_num_obliquity)   ' cos(ε)
-        Dim rad_sintheta As Double = Math.Sin(rad_num_x)           ' sin(Asc)
-        Dim rad_costphitheta As Double = Math.Cos(rad_num_x)       ' cos(Asc)
+        Dim rad_cosepsilon As Double = Math.Cos(rad_num_obliquity)   ' cos(ε)
+        Dim rad_sinasc As Double = Math.Sin(rad_num_asc)           ' sin(Asc)
+        Dim rad_cosasc As Double = Math.Cos(rad_num_asc)       ' cos(Asc)
 
         ' 4.  Right ascension α = atan2( sin(Asc)·cos(ε), cos(Asc) ), brought into [0, 2π)
-        Dim rad_num_alpha As Double = Math.Atan2(rad_sintheta * rad_costheta, rad_costphitheta)
+        Dim rad_num_alpha As Double = Math.Atan2(rad_sinasc * rad_cosepsilon, rad_cosasc)
         If rad_num_alpha < 0 Then rad_num_alpha += 2.0 * pi
 
         ' 5.  Declination δ of ascendant: δ = asin( sin(Asc)·sin(ε) )
         Dim rad_sinepsilon As Double = Math.Sin(rad_num_obliquity)        ' sin(ε)
-        Dim rad_num_delta As Double = Math.Asin(rad_sintheta * rad_sinepsilon)
+        Dim rad_num_delta As Double = Math.Asin(rad_sinasc * rad_sinepsilon)
 
         ' 6. Semi-arc: cos(ω) = -tan(lat)·tan(δ)
         Dim rad_num_tanphi As Double = -Math.Tan(fnrad(_lat))
-        Dim rad_num_tantheta As Double = Math.Tan(rad_num_delta)
-        Dim rad_num_cosec As Double = rad_num_tanphi * rad_num_tantheta
+        Dim rad_num_tandelta As Double = Math.Tan(rad_num_delta)
+        Dim rad_num_cosomega As Double = rad_num_tanphi * rad_num_tandelta
         ' Outside [-1, 1] the point is circumpolar
-        If rad_num_cosec < -1 Or rad_num_cosec > 1 Then
+        If rad_num_cosomega < -1 Or rad_num_cosomega > 1 Then
             Throw New InvalidOperationException($"Circumpolar condition at latitude {_lat}° for Asc={num_Sayan_lagna}°")
         End If
-        Dim rad_num_omega As Double = Math.Acos(rad_num_cosec)
+        Dim rad_num_omega As Double = Math.Acos(rad_num_cosomega)
 
-        Dim rad_trirule_figure As Double = (rad_num_alpha - rad_num_omega)
+        Dim rad_num_sidereal As Double = (rad_num_alpha - rad_num_omega)
         ' Bring into [0, 2π)
-        rad_trirule_figure = modrad(rad_trirule_figure)
+        rad_num_sidereal = modrad(rad_num_sidereal)
         ' 7.  Convert sidereal angle to degrees, then to time (hours)
-        Dim deg_trigalpha As Double = fndeg(rad_trirule_figure)
-        Dim ret_STinHours As Double = fndtoh(deg_trigalpha)
+        Dim deg_sidereal As Double = fndeg(rad_num_sidereal)
+        Dim ret_STinHours As Double = fndtoh(deg_sidereal)
         Return ret_STinHours
     End Function
 
@@ -1341,7 +1341,7 @@ Public Class astrocal
     ''' are added unscaled.
     ''' </summary>
     Private Function sideraltime(ByVal m_b6 As Double, ByVal m_lon As Double, ByVal m_GMT As Double, Optional ByVal m_lst As Double = 0) As Double
-        Dim m_universaltime As Double
+        Dim m_localsidereal As Double
         Dim m_gmst As Double
         'ratio of sidereal to solar time applied to GMT
         Dim ratio As Double = 1
@@ -1351,8 +1351,8 @@ Public Class astrocal
         ' To calculate local sidereal time, need longitude, east positive, in hours
         Dim m_lonh As Double = fndtoh(m_lon)
         ' Local sidereal time in hours
-        m_universaltime = 24 * fnfrac(((m_gmst + m_GMT * ratio + m_lonh) / 24))
-        sideraltime = modtime(m_universaltime)
+        m_localsidereal = 24 * fnfrac(((m_gmst + m_GMT * ratio + m_lonh) / 24))
+        sideraltime = modtime(m_localsidereal)
     End Function
 
     ''''''''''''''''''
@@ -1623,14 +1623,14 @@ Public Class astrocal
                     jn = jn + 1
                     ' Insert the sign boundaries at 30 and 60 degrees
                     If (jn = 193 Or jn = 194 Or jn = 547 Or jn = 548) Then
-                        Dim decimationdelta As Double
+                        Dim signBoundary As Double
                         If (jn = 193 Or jn = 194) Then
-                            decimationdelta = 30
+                            signBoundary = 30
                         Else
-                            decimationdelta = 60
+                            signBoundary = 60
                         End If
                         sayan(jn) = sayan(jn - 1)
-                        sayan(jn - 1) = decimationdelta
+                        sayan(jn - 1) = signBoundary
                         jn += 1
                     End If
 
@@ -1672,7 +1672,7 @@ Public Class astrocal
         Dim m_epsilon As Double = 0.0000001
         Dim max As Integer = 50
         Dim i As Integer
-        Dim m_declina As Double 'Semi-arc angle in radians
+        Dim m_semiarc As Double 'Semi-arc angle in radians
         ' Initial guess for the right ascension of the cusp, offset from the sidereal time by dist hours
         Dim raCusp As Double = fnrad(fnhtod(m_ST + dist))
         ' Iterate until the right ascension converges
@@ -1681,19 +1681,19 @@ Public Class astrocal
             Dim raLast As Double = raCusp
             ' Clamping keeps fncsi from throwing near the poles. Its result lies in [0, π], so the
             ' +π step never applies.
-            m_declina = Sign * Math.Sin(raCusp) * Math.Tan(fnrad(m_obliq)) * Math.Tan(fnrad(m_latused))
+            m_semiarc = Sign * Math.Sin(raCusp) * Math.Tan(fnrad(m_obliq)) * Math.Tan(fnrad(m_latused))
 
-            If (m_declina > 1) Then m_declina = 1
-            If (m_declina < -1) Then m_declina = -1
-            m_declina = fncsi(m_declina)
-            If (m_declina < 0) Then m_declina = m_declina + pi
-            Dim m_st2 As Double = fnrad(fnhtod(m_ST))
+            If (m_semiarc > 1) Then m_semiarc = 1
+            If (m_semiarc < -1) Then m_semiarc = -1
+            m_semiarc = fncsi(m_semiarc)
+            If (m_semiarc < 0) Then m_semiarc = m_semiarc + pi
+            Dim m_ramc As Double = fnrad(fnhtod(m_ST))
             ' Sign 1 measures the fraction of the semi-arc back from RAMC + π; Sign -1 measures
             ' forward from RAMC.
             If Sign = 1 Then
-                raCusp = m_st2 + pi - m_declina / ff
+                raCusp = m_ramc + pi - m_semiarc / ff
             Else
-                raCusp = m_st2 + m_declina / ff
+                raCusp = m_ramc + m_semiarc / ff
             End If
             ''''''''''''''''''''''''''
             If (Math.Abs(raCusp - raLast) < m_epsilon) Then
