@@ -168,7 +168,7 @@ Public Class astrocal
     Private Sub Calc_GMT_B6_AYAN_OBLIQ_ST(ByVal _day As Integer, ByVal _mon As Integer, ByVal _year As Long, ByVal _lst As Double, ByVal _tz As Single, ByVal _lon As Double)
         '''''' Find Greenwich Mean Time
         ''''''''''''''''''''''''''''''''
-        Dim m_GMT As Double = _lst - _tz
+        m_GMT = _lst - _tz
         ' A GMT outside [0, 24) moves the date by one day and wraps month and year. For example,
         ' local time 3.0 in zone 5.5 gives -2.5, which becomes 21.5 on the previous day, and 1
         ' January becomes 31 December of the year before.
@@ -193,31 +193,25 @@ Public Class astrocal
                 End If
             End If
         End If
-        ' The local m_GMT hides the field of the same name, hence the Me. prefix.
-        Me.m_GMT = m_GMT
         ''''''''''''''''''''
         'Find time in terms of b6 (Julian centuries from 1900)
         'Which relates to sidereal time & ayanamsa
-        Dim m_b6 As Double = (julian(_day, _mon, _year) - 2415020 + m_GMT / 24 - 0.5) / 36525
+        m_b6 = (julian(_day, _mon, _year) - 2415020 + m_GMT / 24 - 0.5) / 36525
         ' julian returns the day number at noon, so 0.5 is taken off to reach midnight before
         ' GMT/24 is added. For example, 1 January 2000 at 12:00 GMT gives (2451545 - 2415020 + 0.5
         ' - 0.5) / 36525 = 1.0.
-        Me.m_b6 = m_b6
         '''''''''''''''''''''''''
         'Find ayanamsa for this date/time
-        Dim ayan As Double = ayanamsha(myayan, m_b6, DecimalYear(_year, _mon, _day))
         ' The ayanamsa uses the date after the GMT rollover, not the local date.
-        m_ayan = ayan
+        m_ayan = ayanamsha(myayan, m_b6, DecimalYear(_year, _mon, _day))
         '''''''''''''''''''''''''''''''''
         'Find obliquity of the ecliptic
-        Dim obliq As Double = 23.452294 - 0.0130125 * m_b6
+        m_obliq = 23.452294 - 0.0130125 * m_b6
         ' At b6 = 1 this gives about 23.4393 degrees.
-        Me.m_obliq = obliq
         '''''''''''''''''''''''''''''
         'Calculate sidereal time for this chart
-        Dim ST As Double = sideraltime(m_b6, _lon, m_GMT, 0)
+        m_ST = sideraltime(m_b6, _lon, m_GMT, 0)
         ' Sidereal time is in hours, in [0, 24).
-        m_ST = ST
     End Sub
 
     ''' <summary>
@@ -229,16 +223,6 @@ Public Class astrocal
         ' Require initialization
         EnsureInitialized()
 
-        ' Store parameters
-        Dim m_day As Integer = _day
-        Dim m_mon As Integer = _mon
-        Dim m_year As Long = _year
-        Dim m_lst As Double = _lst
-        Dim m_tz As Single = _tz
-        Dim m_lon As Double = _lon
-        Dim m_lat As Double = _lat
-        Dim m_BhavaMadhya As Boolean = _BhavaMadhya
-
         day = _day
         Month = _mon
         year = _year
@@ -246,13 +230,13 @@ Public Class astrocal
         TimeZoneOffset = _tz
         lon = _lon : lat = _lat
 
-        Calc_GMT_B6_AYAN_OBLIQ_ST(m_day, m_mon, m_year, m_lst, m_tz, m_lon)
+        Calc_GMT_B6_AYAN_OBLIQ_ST(_day, _mon, _year, _lst, _tz, _lon)
         '''''''''''''''''''''
         'Start finding the cusps
 
         'First find longitude of east intersection of ascendant
         Dim ascen As Double = fntni(-Math.Sin(fnrad(fnhtod(m_ST))) * Math.Cos(fnrad(m_obliq)) _
-                                    - Math.Tan(fnrad(m_lat)) * Math.Sin(fnrad(m_obliq)), _
+                                    - Math.Tan(fnrad(_lat)) * Math.Sin(fnrad(m_obliq)), _
                                     Math.Cos(fnrad(fnhtod(m_ST))))
 
         ' fntni takes (x, y) and hands them to Math.Atan2 as (y, x). The ascendant is therefore
@@ -303,7 +287,7 @@ Public Class astrocal
                     Case 6
                         dist = 4 : ff = 1.5 : Sign = -1
                 End Select
-                Call placidus(m_ST, m_obliq, m_lat, dist, ff, Sign)
+                Call placidus(m_ST, m_obliq, _lat, dist, ff, Sign)
                 If i = 5 Then HouseCusp = HouseCusp + 180
                 If i = 6 Then HouseCusp = HouseCusp + 180
                 ' placidus returns a tropical longitude, so KP subtracts the ayanamsa here; the
@@ -332,7 +316,7 @@ Public Class astrocal
             ' With BhavaMadhya False, each house starts at the midpoint between the previous cusp
             ' and its own. Using the example above, cusps 1 to 6 become 355, 25, 55, 85, 115 and
             ' 145.
-            If m_BhavaMadhya = False Then
+            If _BhavaMadhya = False Then
                 Dim hsvaluesb4(12) As Double
                 hsvaluesb4(2) = moddeg(hsvalues(1) + h2m / 2)
                 hsvaluesb4(3) = moddeg(hsvalues(2) + h2m / 2)
@@ -362,16 +346,6 @@ Public Class astrocal
         ' Require initialization
         EnsureInitialized()
 
-        ' Store parameters
-        Dim m_day As Integer = _day
-        Dim m_mon As Integer = _mon
-        Dim m_year As Long = _year
-        Dim m_lst As Double = _lst
-        Dim m_tz As Single = _tz
-        Dim m_lon As Double = _lon
-        Dim m_lat As Double = _lat
-        Dim m_kpnumber As Integer = _kpnumber
-
         ' Update public fields
         day = _day
         Month = _mon
@@ -382,18 +356,18 @@ Public Class astrocal
         lat = _lat
         KpNumber = _kpnumber
 
-        Calc_GMT_B6_AYAN_OBLIQ_ST(m_day, m_mon, m_year, m_lst, m_tz, m_lon)
+        Calc_GMT_B6_AYAN_OBLIQ_ST(_day, _mon, _year, _lst, _tz, _lon)
         Dim TASC As Double
         ' sayanlagna249 and sayanlagna2193 return a tropical longitude with the ayanamsa added,
         ' which SAYATOST needs. Taking the ayanamsa off again gives the sidereal cusp 1. Only
         ' Kp249 and Kp2193 set TASC and cusp 1.
         If mychart = TypeofChart.Kp249 Then
-            TASC = SAYATOST(m_lat, sayanlagna249(m_kpnumber, m_ayan))
-            hsvalues(1) = moddeg(sayanlagna249(m_kpnumber, m_ayan) - m_ayan + 0.0001) 'first house
+            TASC = SAYATOST(_lat, sayanlagna249(_kpnumber, m_ayan))
+            hsvalues(1) = moddeg(sayanlagna249(_kpnumber, m_ayan) - m_ayan + 0.0001) 'first house
         End If
         If mychart = TypeofChart.Kp2193 Then
-            TASC = SAYATOST(m_lat, sayanlagna2193(m_kpnumber, m_ayan))
-            hsvalues(1) = moddeg(sayanlagna2193(m_kpnumber, m_ayan) - m_ayan + 0.0001) 'first house
+            TASC = SAYATOST(_lat, sayanlagna2193(_kpnumber, m_ayan))
+            hsvalues(1) = moddeg(sayanlagna2193(_kpnumber, m_ayan) - m_ayan + 0.0001) 'first house
         End If
         'Next find longitude of intersection of MC with ecliptic
         Dim mc As Double = Math.Atan(Math.Tan(fnrad(fnhtod(TASC))) / Math.Cos(fnrad(m_obliq)))
@@ -421,7 +395,7 @@ Public Class astrocal
                 Case Else
 
             End Select
-            Call placidus(TASC, m_obliq, m_lat, dist, ff, Sign)
+            Call placidus(TASC, m_obliq, _lat, dist, ff, Sign)
 
             ' Only one field is set by "placidus". This is:-
             ' HouseCusp containing the longitude of the cusp which is being evaluated in this iteration.
@@ -436,7 +410,7 @@ Public Class astrocal
             hsvalues(i + 6) = moddeg(hsvalues(i) + 180)
         Next
         ' m_ST holds the birth sidereal time again; TASC served only for the cusps.
-        m_ST = sideraltime(m_b6, m_lon, m_GMT, 0)
+        m_ST = sideraltime(m_b6, _lon, m_GMT, 0)
     End Sub
 
     ''' <summary>
@@ -454,16 +428,9 @@ Public Class astrocal
     ''' </summary>
     Public Sub planetcal(ByVal _day As Integer, ByVal _mon As Integer, ByVal _year As Long, ByVal _lst As Double, ByVal _tz As Single, ByVal _lon As Double, ByVal _lat As Double)
         EnsureInitialized()
-        Dim m_day As Integer = _day
-        Dim m_mon As Integer = _mon
-        Dim m_year As Long = _year
-        Dim m_lst As Double = _lst
-        Dim m_tz As Single = _tz
-        Dim m_lon As Double = _lon
-        EnsureInitialized()
         '''''''''''''''
         'Find 'b6' (used for ephemeris formulae) & ayanamsa
-        Calc_GMT_B6_AYAN_OBLIQ_ST(m_day, m_mon, m_year, m_lst, m_tz, m_lon)
+        Calc_GMT_B6_AYAN_OBLIQ_ST(_day, _mon, _year, _lst, _tz, _lon)
         ''''''''''''''''''
         '' Set longitude array to zero and retrograde array to false
         Dim i As Integer
@@ -583,7 +550,6 @@ Public Class astrocal
             Else
                 FortunaValue = moddeg(m_lagna + m_sun - m_moon)
             End If
-            FortunaValue = FortunaValue
         End If
     End Function
     ''' <summary>
@@ -1249,7 +1215,6 @@ Public Class astrocal
         rahu = rahu + (0.1176 * Math.Sin(2 * j))
         rahu = rahu - (0.0801 * Math.Sin(2 * (i - j)))
         rahu = moddeg(rahu)
-        rahu = rahu
         Return rahu
     End Function
 
@@ -1511,8 +1476,6 @@ Public Class astrocal
         Dim i, j, k As Integer
         Dim result As Double
 
-        Dim m_ayan As Double = ayanval
-
         bal(1) = 7 / 9
         bal(2) = 20 / 9
         bal(3) = 2 / 3
@@ -1570,7 +1533,7 @@ Public Class astrocal
         Next
         result = sayanlagna(inputkpnumber)
         ' Return the longitude coerced to [0, 360)
-        Return moddeg(result + m_ayan)
+        Return moddeg(result + ayanval)
     End Function
 
     ''' <summary>
@@ -1585,7 +1548,6 @@ Public Class astrocal
             Throw New ArgumentOutOfRangeException(NameOf(inputkpnumber), inputkpnumber, "KP number must be between 1 and 2193")
         End If
 
-        Dim aa As Double = ayanval ' Ayanamsha
         Dim jy, jz, jx, js, jn, jn2, jn1 As Integer
         Dim recdiff As Double
         Dim st(9) As Double
@@ -1652,7 +1614,7 @@ Public Class astrocal
         Next
         'Return the cusp longitude.
         result = sayan(inputkpnumber - 1)
-        Return moddeg(result + aa)
+        Return moddeg(result + ayanval)
     End Function
 
     ''' <summary>
