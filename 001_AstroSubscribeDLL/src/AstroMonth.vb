@@ -2,15 +2,14 @@ Public Class AstroMonth
     Public Const EPS = 1 / 86400.0 ' One second
     'returns the julian date
     Public Function julian(ByVal d As Integer, ByVal M As Integer, ByVal y As Long) As Double
-        Dim jd As Double, aa As Double, gy As Double
+        Dim aa As Double, gy As Double
         gy = 12 * (y + 4800) + M - 3
         aa = (2 * (gy - Int(gy / 12) * 12) + 7 + 365 * gy) / 12
         aa = Int(aa) + d + Int(gy / 48) - 32083
         If (aa > 2299171) Then
             aa = aa + Int(gy / 4800) - Int(gy / 1200) + 38
         End If
-        jd = aa
-        julian = jd
+        julian = aa
     End Function
 
 
@@ -80,7 +79,7 @@ Public Class AstroMonth
     ' ------------------------------------------------------------------------
     ' HELPER: floor(dividend/divisor)
     ' ------------------------------------------------------------------------
-    Private Function Z(ByVal dividend As Double, ByVal divisor As Double) As Integer
+    Private Function FloorDiv(ByVal dividend As Double, ByVal divisor As Double) As Integer
         Return CInt(Math.Floor(dividend / divisor))
     End Function
 
@@ -91,7 +90,7 @@ Public Class AstroMonth
     Public Function TithiIndex(ByVal sidLonSun As Double,
                            ByVal sidLonMoon As Double) As Integer
         Dim dL As Double = Norm(sidLonMoon - sidLonSun) ' Δlongitude ∈[0,360)
-        Return Z(dL, 12.0) + 1                          ' integer division by 12°, + 1
+        Return FloorDiv(dL, 12.0) + 1                   ' integer division by 12°, + 1
     End Function
 
     ' ------------------------------------------------------------------------
@@ -107,7 +106,7 @@ Public Class AstroMonth
     ' SOLAR SIGN: 0=Aries (0–30°), 1=Taurus (30–60°), …, 11=Pisces (330–360°)
     ' ------------------------------------------------------------------------
     Public Function SolarSign(ByVal sidLonSun As Double) As Integer
-        Return Z(Norm(sidLonSun), 30.0)  ' 0…11
+        Return FloorDiv(Norm(sidLonSun), 30.0)  ' 0…11
     End Function
 
     ' ------------------------------------------------------------------------
@@ -180,10 +179,7 @@ Public Class AstroMonth
                    Dim t1 = New astrocal(astrocal.TypeOfMethod.vedic, astrocal.TypeOfAyan.Lahiri,
                                               astrocal.TypeofChart.birth, False)
                    t1.planetcal(dd, em, yyyy, lst, tz, lon, lat)
-
-                   Dim planetval As Double = CDbl(t1.planetvalue(2))
-
-                   Return planetval
+                   Return CDbl(t1.planetvalue(2))
                End Function
     End Function
 
@@ -394,10 +390,10 @@ Public Class AstroMonth
             Dim Name As String = LunarMonthName(SolarSign(sidLonAtBoundary))
 
             ' 5) Detect Adhika/Kshaya by comparing the sun's sign at both boundaries
-            Dim m_solarsign_start_num As Integer = SolarSign(sunLon(nameBoundary))
+            Dim solarsign_start_num As Integer = SolarSign(sunLon(nameBoundary))
             Dim solarsign_end_num As Integer = SolarSign(sunLon(nextBoundary))
             ' Calculate solar month change
-            Dim month_jump As Integer = (solarsign_end_num - m_solarsign_start_num + 12) Mod 12
+            Dim month_jump As Integer = (solarsign_end_num - solarsign_start_num + 12) Mod 12
 
             ' Solar month not crossed: month jump is zero , Adhika month
             ' Two Solar month crossed: month jump is two, Kshaya month
@@ -503,12 +499,6 @@ Public Class AstroMonth
         ' 1) Boundaries of the current Amanta month:
         Dim prevBoundary = PrevNewMoon(jd, sunLon, moonLon)
         Dim nextBoundary = NextNewMoon(prevBoundary + 0.1, sunLon, moonLon)
-        Dim day1, month1, year1 As Integer
-        Dim hour1 As Double
-        JDToDate(prevBoundary, day1, month1, year1, hour1)
-        Dim day2, month2, year2 As Integer
-        Dim hour2 As Double
-        JDToDate(nextBoundary, day2, month2, year2, hour2)
 
         ' 2.5) Detect Adhika/Kshaya by comparing the name at two boundary types
         Dim SolarSignNumberStartOfMonth As Integer = SolarSign(sunLon(prevBoundary))
@@ -535,9 +525,6 @@ Public Class AstroMonth
             ' in such cases give previous full moon instead ( the non real one , as two full moon have never occured so close)
             middle_full_moon = PrevFullMoon(nextBoundary - EPS, sunLon, moonLon)
         End If
-        Dim dayMid, monthMid, yearMid As Integer
-        Dim hourMid As Double
-        JDToDate(middle_full_moon, dayMid, monthMid, yearMid, hourMid)
         '' middle full moon signifies previous naming of month ( amanta and starting of new month by north india convention)
         Dim sidLonAtStart As Double = moonLon(middle_full_moon)
         Dim signAtStart As Integer = SolarSign(sidLonAtStart)
