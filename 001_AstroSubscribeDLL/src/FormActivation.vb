@@ -215,8 +215,7 @@ Public Class FormActivation
         txtActivationKey.Focus()
     End Sub
 
-    Private Sub ComboBox1_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbProductID.SelectedIndexChanged
-        Dim lic As New AstroLicense
+    Private Sub cmbProductID_SelectedIndexChanged(sender As Object, e As EventArgs) Handles cmbProductID.SelectedIndexChanged
         Dim index As Integer
         ' The period box is shown by default, and only the trial and full choices hide it.
         txtSubscription.Visible = True
