@@ -32,39 +32,39 @@ Public Module Module1
             ' A path containing spaces arrives split across arguments, so it is rebuilt with
             ' single spaces. Runs of spaces or tabs in the real path are lost.
             inputFilePath = String.Join(" ", filePath.ToArray())
-            Dim ejsonContent As String = File.ReadAllText(inputFilePath.Trim())
+            Dim fileContent As String = File.ReadAllText(inputFilePath.Trim())
 
             ' An unrecognised report type produces nothing, but the input file is still deleted in
             ' Finally.
             If reportType = "OnePageReport" Then
-                Call1pageReport(ejsonContent)
+                Call1pageReport(fileContent)
             ElseIf reportType = "DBAReport" Then
-                callDBAReport(ejsonContent)
+                callDBAReport(fileContent)
             ElseIf reportType = "PersonalityReport" Then
-                CallpersonalityReport(ejsonContent)
+                CallpersonalityReport(fileContent)
             ElseIf reportType = "PredictionReport" Then
-                CallPredictionReport(ejsonContent)
+                CallPredictionReport(fileContent)
             ElseIf reportType = "CategoryReport" Then
-                CallCategoryReport(ejsonContent)
+                CallCategoryReport(fileContent)
             ElseIf reportType = "ClientReport" Then
-                CallClientReport(ejsonContent)
+                CallClientReport(fileContent)
             ElseIf reportType = "FullKPReport" Then
-                CallKPfullpageReport(ejsonContent)
+                CallKPfullpageReport(fileContent)
             ElseIf reportType = "FullVedicReport" Then
-                CallVedicFullpageReport(ejsonContent)
+                CallVedicFullpageReport(fileContent)
             ElseIf reportType = "MatchMakingReport" Then
-                CallMatchMakingReport(ejsonContent)
+                CallMatchMakingReport(fileContent)
             ElseIf reportType = "AnnualHoroscope" Then
                 ' Annual horoscopes share the one-page layout and input format.
-                Call1pageReport(ejsonContent)
+                Call1pageReport(fileContent)
             ElseIf reportType = "MuhurthaReport" Then
-                callMuhurtham(ejsonContent)
+                callMuhurtham(fileContent)
             End If
         Catch ex As Exception
             ' The message, then the stack trace, and a failing exit code for the caller. ReadLine
             ' keeps the console open so it can be read.
             Console.WriteLine(ex.Message)
-            Console.Write(ex.StackTrace.ToString)
+            Console.Write(ex.StackTrace)
             Environment.ExitCode = 1
             Console.ReadLine()
         Finally
@@ -76,8 +76,7 @@ Public Module Module1
         End Try
     End Sub
     Private Sub callMuhurtham(sJsonobj As String)
-        Dim i As String = sJsonobj
-        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(i.ToString)
+        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(sJsonobj)
         ' Each section is itself a JSON string inside the outer object, so it is deserialized a
         ' second time.
         Dim userobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("UserInfo"))
@@ -87,16 +86,14 @@ Public Module Module1
         ReportsUtil.ViewFile(report.GenerateReport)
     End Sub
     Private Sub CallClientReport(sJsonobj As String)
-        Dim i As String = sJsonobj
-        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(i.ToString)
+        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(sJsonobj)
         Dim userobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("UserInfo"))
         Dim ClientObj = New JavaScriptSerializer().Deserialize(Of Object)(obj("ClientInfo"))
         Dim report As ClientReport = New ClientReport(userobj, ClientObj)
         ReportsUtil.ViewFile(report.GenerateReport)
     End Sub
     Private Sub CallCategoryReport(sJsonobj As String)
-        Dim i As String = sJsonobj
-        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(i.ToString)
+        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(sJsonobj)
         Dim userobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("UserInfo"))
         Dim CategoryObj = New JavaScriptSerializer().Deserialize(Of Object)(obj("CategoryInfo"))
         Dim report As CategoryReport = New CategoryReport(userobj, CategoryObj)
@@ -108,8 +105,8 @@ Public Module Module1
         ' 2. Input with no image section throws here.
         Dim imageParams = sJsonobj.Split(delimiter)
         Dim imgStream = Base64StringToMemoryStream(imageParams(2))
-        Dim i As String = imageParams(0)
-        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(i.ToString)
+        Dim jsonText As String = imageParams(0)
+        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(jsonText)
         Dim userobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("UserInfo"))
         Dim houseobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("HouseInfo"))
         Dim planetobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("PlanetInfo"))
@@ -120,9 +117,9 @@ Public Module Module1
     End Sub
     Private Sub callDBAReport(sJsonobj As String)
         ' Only the JSON piece is used; any image pieces are ignored for this report.
-        Dim arROuput() = sJsonobj.Split(delimiter)
-        Dim i As String = arROuput(0)
-        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(i.ToString)
+        Dim imageParams() = sJsonobj.Split(delimiter)
+        Dim jsonText As String = imageParams(0)
+        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(jsonText)
         Dim userobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("UserInfo"))
         Dim dasobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("Dasa"))
         Dim AntaraObj = New JavaScriptSerializer().Deserialize(Of Object)(obj("Antara"))
@@ -134,8 +131,8 @@ Public Module Module1
     Private Sub CallpersonalityReport(sJsonobj As String)
         Dim imageParams = sJsonobj.Split(delimiter)
         Dim imgStream = Base64StringToMemoryStream(imageParams(2))
-        Dim i As String = imageParams(0)
-        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(i.ToString)
+        Dim jsonText As String = imageParams(0)
+        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(jsonText)
         Dim userobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("UserInfo"))
         Dim personalityObject = New JavaScriptSerializer().Deserialize(Of Object)(obj("Personality"))
 
@@ -145,8 +142,8 @@ Public Module Module1
     Private Sub CallPredictionReport(sJsonobj As String)
         Dim imageParams() = sJsonobj.Split(delimiter)
         Dim imgStream = Base64StringToMemoryStream(imageParams(2))
-        Dim i As String = imageParams(0)
-        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(i.ToString)
+        Dim jsonText As String = imageParams(0)
+        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(jsonText)
         Dim userobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("UserInfo"))
         Dim houseobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("HouseInfo"))
         Dim planetobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("PlanetInfo"))
@@ -158,14 +155,14 @@ Public Module Module1
         ReportsUtil.ViewFile(report.GenerateReport)
     End Sub
     Private Sub CallKPfullpageReport(sJsonobj As String)
-        Dim arROuput() = sJsonobj.Split(delimiter)
+        Dim imageParams() = sJsonobj.Split(delimiter)
 
-        Dim i As String = arROuput(0)
+        Dim jsonText As String = imageParams(0)
 
         ' The whole split array is passed, not just the images. The helper drops the JSON at index
         ' 0 and the empty pieces itself.
-        Dim lstImgStreams As List(Of MemoryStream) = Base64StringToMemoryStreamList(arROuput)
-        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(i.ToString)
+        Dim lstImgStreams As List(Of MemoryStream) = Base64StringToMemoryStreamList(imageParams)
+        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(jsonText)
 
         Dim userobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("UserInfo"))
         Dim houseobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("HouseInfo"))
@@ -184,13 +181,13 @@ Public Module Module1
         ReportsUtil.ViewFile(report.GenerateReport)
     End Sub
     Private Sub CallVedicFullpageReport(sJsonobj As String)
-        Dim arROuput() = sJsonobj.Split(delimiter)
+        Dim imageParams() = sJsonobj.Split(delimiter)
 
-        Dim i As String = arROuput(0)
+        Dim jsonText As String = imageParams(0)
 
-        Dim lstImgStreams As List(Of MemoryStream) = Base64StringToMemoryStreamList(arROuput)
+        Dim lstImgStreams As List(Of MemoryStream) = Base64StringToMemoryStreamList(imageParams)
 
-        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(i.ToString)
+        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(jsonText)
 
         Dim userobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("UserInfo"))
         Dim houseobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("HouseInfo"))
@@ -209,13 +206,13 @@ Public Module Module1
         ReportsUtil.ViewFile(report.GenerateReport)
     End Sub
     Sub CallMatchMakingReport(sJsonobj As String)
-        Dim arROuput() = sJsonobj.Split(delimiter)
+        Dim imageParams() = sJsonobj.Split(delimiter)
 
-        Dim i As String = arROuput(0)
+        Dim jsonText As String = imageParams(0)
 
-        Dim lstImgStreams As List(Of MemoryStream) = Base64StringToMemoryStreamList(arROuput)
+        Dim lstImgStreams As List(Of MemoryStream) = Base64StringToMemoryStreamList(imageParams)
 
-        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(i.ToString)
+        Dim obj = New JavaScriptSerializer().Deserialize(Of Object)(jsonText)
 
         Dim userobj = New JavaScriptSerializer().Deserialize(Of Object)(obj("UserInfo"))
         Dim prospectObj = New JavaScriptSerializer().Deserialize(Of Object)(obj("ProspectInfo"))
